@@ -2931,10 +2931,13 @@ Public Class KeyinCommands
                 Next
                 [of].Close()
 
-                Dim fi As New FileInfo(htmlName)
-                If fi.Exists Then
-                    System.Diagnostics.Process.Start(htmlName)
-                End If
+                Try
+                    Dim fi As New FileInfo(htmlName)
+                    If fi.Exists Then
+                        System.Diagnostics.Process.Start(htmlName)
+                    End If
+                Catch ex As Exception
+                End Try
             End If
 
 

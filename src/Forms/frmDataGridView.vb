@@ -1,0 +1,13 @@
+''' <summary>
+''' Shows one file's element errors in DataGridView1, one row per element, under status labels.
+''' Shown modeless.
+''' </summary>
+Public Class frmDataGridView
+
+    Public errorEntities As Integer
+    Public totalEntities As Integer
+    Public activefilename As String = ""
+    Public rulefilename As String = ""
+    Public qcyear As String = ""
+
+End Class
