@@ -4,4 +4,13 @@
 ''' </summary>
 Public Class frmClosing
 
+    ''' <summary>
+    ''' Also handles the window messages waiting, so that the form is on screen and drawn before
+    ''' the caller blocks its thread.
+    ''' </summary>
+    Public Overrides Sub Refresh()
+        MyBase.Refresh()
+        System.Windows.Forms.Application.DoEvents()
+    End Sub
+
 End Class
