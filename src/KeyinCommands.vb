@@ -1057,13 +1057,14 @@ Public Class KeyinCommands
         Dim fileInCorrectFolder As Boolean = False
         Dim isFileInCorrectFolderDetail As Boolean = False
         ' Detailed reports always scan, even outside the discipline folder, and keep the folder
-        ' result only in isFileInCorrectFolderDetail. Summary scans let the folder check decide
-        ' whether the file is scanned at all.
+        ' result in isFileInCorrectFolderDetail. Summary scans let the folder check decide
+        ' whether the file is scanned at all, and keep its result there too.
         If detailReport Then
             fileInCorrectFolder = True
             isFileInCorrectFolderDetail = Files.IsFileInCorrectDirectory(filename.ToLower())
         Else
             fileInCorrectFolder = Files.IsFileInCorrectDirectory(filename.ToLower())
+            isFileInCorrectFolderDetail = fileInCorrectFolder
         End If
         Dim ruleFound As Boolean = False
 

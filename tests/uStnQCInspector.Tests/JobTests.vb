@@ -107,13 +107,15 @@ Public Class JobTests
 
     <Fact>
     Public Sub CheckShowsTheResultInTheSelfClosingFormForAnyFile()
-        Dim root As String = MakeProject(Dgn("roadway/dsgnrd01.dgn", Failing), Dgn("roadway/dsgnrd02.dgn", OneErrorInFour))
+        Dim root As String = MakeProject(Dgn("roadway/dsgnrd01.dgn", Failing), Dgn("roadway/dsgnrd02.dgn", OneErrorInFour), Dgn("roadway/dsgnrd03.dgn", "level EOP_dp 102", "line level=EOP_dp"))
         Dim active As String = Path.Combine(root, "roadway/dsgnrd01.dgn")
         Dim other As String = Path.Combine(root, "roadway/dsgnrd02.dgn")
+        Dim clean As String = Path.Combine(root, "roadway/dsgnrd03.dgn")
         Start(active)
         Assert.Equal("QC Check: File: " & active & vbLf & vbLf & "Compliance: 50%", Watch(Sub() Host.RunKeyin("QC CHECK")).Single())
         Assert.Empty(OpenWindows(Of frmDataGridView)())
         Assert.Equal("QC Check: File: " & other & vbLf & vbLf & "Compliance: 75%", Watch(Sub() KeyinCommands.QCQuick(other, False, True)).Single())
+        Assert.Equal("QC Check: File: " & clean & vbLf & vbLf & "Compliance: 100%" & vbCrLf & "Number of Elements Scanned: 1", Watch(Sub() KeyinCommands.QCQuick(clean, False, True)).Single())
         Assert.Equal(active, Utilities.ComApp.ActiveDesignFile.FullName)
     End Sub
 
