@@ -257,8 +257,8 @@ Public Class KeyinCommands
             Dim originalModel As String = m_App.ActiveModelReference.Name
             Dim detailedReport As Boolean = False
 
-            ' File-close checks are suppressed during the batch. They are turned back on in the
-            ' completed-run block below.
+            ' File-close checks are suppressed during the batch. They are turned back on once the
+            ' dialog loop ends, whether the run completed or was cancelled.
             suppressFileCloseCheck = True
 
             Dim processLoop As Boolean = False
@@ -331,9 +331,8 @@ Public Class KeyinCommands
 
                 m_App.ActiveDesignFile.Models.Item(originalModel).Activate()
 
-                suppressFileCloseCheck = False
-
             End If
+            suppressFileCloseCheck = False
 
 
         Else
@@ -1092,7 +1091,17 @@ Public Class KeyinCommands
                     dgnFile = DirectCast(m_App.OpenDesignFile(filename, True), MicroStationDGN.DesignFile)
                 End If
             Catch eV7z As System.Exception
-                Dim ploik As Integer = 0
+                ' A file that cannot be opened is reported as corrupt or access denied, and the
+                ' batch goes on with the next file.
+                Dim fileerror As New clsFileError
+                fileerror.inValidFilename = True
+                fileerror.numEntities = -1
+                fileerror.numErrors = -1
+                fileerror.ruleFilename = If(ruleFound, rule, "None")
+                fileerror.lastModifiedDate = lastmodified
+                fileerror.lastSavedBy = "(file corrupted or access denied)"
+                fileerror.fileHash = sha1
+                Return fileerror
             End Try
         Else
             dgnFile = DirectCast(m_App.ActiveDesignFile, MicroStationDGN.DesignFile)
@@ -1104,6 +1113,8 @@ Public Class KeyinCommands
         Catch
             lastSavedBy = "(unknown)"
         End Try
+        ' A file that is not scanned is closed here when it was opened for program access.
+        If Not (ruleFound AndAlso fileInCorrectFolder) AndAlso dgnFile IsNot m_App.ActiveDesignFile Then dgnFile.Close()
 
         If ruleFound = True AndAlso fileInCorrectFolder Then
 
@@ -1147,6 +1158,8 @@ Public Class KeyinCommands
                 MessageBox.Show(eV7z.Message)
                 Debug.Print("Error in uStnQCInspector.ScanFile routine")
             End Try
+            ' A file opened for program access is closed once its models are scanned.
+            If dgnFile IsNot m_App.ActiveDesignFile Then dgnFile.Close()
             Dim fileerror As New clsFileError
             If Files.IsCriticalFile(maskName) Then
                 fileerror.isCriticalFile = True
@@ -1569,8 +1582,9 @@ Public Class KeyinCommands
                         End Try
                     End If
                     Try
-                        ' Set either by Check2DModel on a matched exception or by the override
-                        ' branch above. Each occurrence adds one to that named exception's count.
+                        ' Set either by Check2DModel or Check3DModel on a matched exception or by
+                        ' the override branch above. Each occurrence adds one to that named
+                        ' exception's count.
                         If openfilehasexceptions Then
                             recordException(fileExceptions, exceptionEntry)
                         End If
@@ -1716,15 +1730,16 @@ Public Class KeyinCommands
                                                 ByRef byLevelStyle As Boolean)
 
         ' A level number found critical once is cached in criticalLayerNumbers for the rest of the
-        ' file. The three flags are then taken from the standard entry with this number. A
-        ' non-critical level leaves them False, so QCElement checks nothing.
+        ' file. The three flags are then taken from the standard entry with this number, or else
+        ' with this name. A non-critical level leaves them False, so QCElement checks nothing.
         If criticalLayerNumbers.Contains(levelNumber) OrElse isLayerCritical(levelName, levelNumber, levelList) Then
             If Not criticalLayerNumbers.Contains(levelNumber) Then
                 criticalLayerNumbers.Add(levelNumber)
 
             End If
-            ' Looked up by number even when isLayerCritical matched by name.
+            ' Looked up by number, then by name when isLayerCritical matched by name alone.
             Dim lvl As Domain.ConnectLevelData = getLevelDataByLevelNumber(levelNumber, levelList)
+            If lvl Is Nothing Then lvl = getLevelData(levelName, levelList)
             byLevelColor = lvl.IsByLevelColor
             byLevelWeight = lvl.IsByLevelWeight
             byLevelStyle = lvl.IsByLevelLineStyle
@@ -1927,8 +1942,8 @@ Public Class KeyinCommands
                                     ByVal levelList As List(Of Domain.ConnectLevelData),
                                     ByVal detailReport As Boolean,
                                     ByVal exceptionList As List(Of ruleExceptions),
-                                    ByVal exceptionEntry1 As ruleExceptions,
-                                    ByVal entityHasOverride As Boolean,
+                                    ByRef exceptionEntry1 As ruleExceptions,
+                                    ByRef entityHasOverride As Boolean,
                                     ByVal isCellSubElement As Boolean,
                                     ByVal rule As String)
 
@@ -2971,7 +2986,8 @@ Public Class KeyinCommands
                         qcReportItem._Rule = "Rule: N/A (Invalid Filename)"
                     End If
                 Else
-                    If Not qcres.Value.isFileInCorrectFolder Then
+                    ' Detailed scans keep the folder result in isFileInCorrectFolderDetail.
+                    If Not qcres.Value.isFileInCorrectFolder OrElse (detailedReport AndAlso Not qcres.Value.isFileInCorrectFolderDetail) Then
                         qcReportItem._QCStatus = "QC Status: Failed (file not located in correct discipline folder)"
                         qcReportItem._ComplianceString = "Compliance: 0%"
                         qcReportItem._Rule = "Rule: " + qcres.Value.ruleFilename

@@ -141,12 +141,15 @@ Public Class JobTests
         Dim root As String = MakeProject(Dgn("roadway/dsgnrd01.dgn", Failing),
             Dgn("roadway/dsgnrd05.dgn", "level EOP_dp 102", "level Temp_Detour 51", "model Design", "line level=EOP_dp", "line level=Temp_Detour color=5 weight=2 style=Dashed"),
             Dgn("roadway/sketch01.dgn", "level Sketch 50", "line level=Sketch"),
+            Dgn("roadway/dsgnrd09.dgn", "unreadable"),
+            Dgn("roadway/drgrd02.dgn", "level StormPipe_dp 201", "line level=StormPipe_dp"),
             Dgn("roadway/eng_data/roadway_exception.csv", "TempDetour,Temporary detour,Temp_Detour,5,2,Dashed"))
         Dim folder As String = Path.Combine(root, "roadway")
         Start(Path.Combine(folder, "dsgnrd01.dgn"))
         Try
             Watch(Sub() Host.RunKeyin("QC BATCH"), Press(DialogResult.Cancel))
             Assert.Single(Directory.GetFiles(Path.Combine(folder, "eng_data")))
+            Assert.False(QC.suppressFileCloseCheck)
 
             Watch(Sub() Host.RunKeyin("QC BATCH"), PickFiles("qa", False))
             Dim lines As String() = File.ReadAllLines(Path.Combine(folder, "eng_data", "qa.txt"))
@@ -155,10 +158,12 @@ Public Class JobTests
             Assert.Contains("SHA Hashcode: " & KeyinCommands.CalcHash(Path.Combine(folder, "dsgnrd01.dgn")), lines)
             Assert.Contains("Exception: TempDetour (1) Temporary detour", lines)
             Assert.Equal("QC Status: Failed (Invalid Filename)", lines(Array.IndexOf(lines, "Filename: " & Path.Combine(folder, "sketch01.dgn")) + 1))
+            Assert.Equal("QC Status: Failed (file is either corrupt or access denied)", lines(Array.IndexOf(lines, "Filename: " & Path.Combine(folder, "dsgnrd09.dgn")) + 1))
             Assert.False(File.Exists(Path.Combine(folder, "eng_data", "qa.txt.html")))
 
             Watch(Sub() Host.RunKeyin("QC BATCH"), PickFiles("detail", True))
-            Assert.True(File.Exists(Path.Combine(folder, "eng_data", "detail.txt")))
+            lines = File.ReadAllLines(Path.Combine(folder, "eng_data", "detail.txt"))
+            Assert.Equal("QC Status: Failed (file not located in correct discipline folder)", lines(Array.IndexOf(lines, "Filename: " & Path.Combine(folder, "drgrd02.dgn")) + 1))
             Assert.True(File.Exists(Path.Combine(folder, "eng_data", "detail.txt.html")))
         Finally
             QC.suppressFileCloseCheck = True

@@ -58,13 +58,15 @@ Public Class RuleTests
     <Fact>
     Public Sub ThreeDModelsAllowOnlyStandardModelLevelsAndCaptureTheFeature()
         Dim root As String = MakeProject(Dgn("roadway/dsgnrd01.dgn",
-            "level Pavement_pm 120", "level Curb_dp 104", "level Text_Roadway_dp 106", "level Foo_pm 5", "level Road 121", "model Design-3d",
+            "level Pavement_pm 120", "level Curb_dp 104", "level Text_Roadway_dp 106", "level Foo_pm 5", "level Road 121", "level Tmp_pm 7", "model Design-3d",
             "line level=Pavement_pm", "line level=Curb_dp feature=Curb definition=Curb>~Lin", "line level=Text_Roadway_dp",
-            "line level=Foo_pm", "line level=Road"))
+            "line level=Foo_pm", "line level=Road", "line level=Tmp_pm"),
+            Dgn("roadway/eng_data/roadway_exception.csv", "Tmp3D,Temporary,Tmp_pm,-1,-1,Style_ByLevel"))
         Dim errors As clsEntityErrorList = Nothing
         Dim result As clsFileError = Scan(Path.Combine(root, "roadway/dsgnrd01.dgn"), errors)
-        Assert.Equal(5, result.numEntities)
+        Assert.Equal(6, result.numEntities)
         Assert.Equal(3, result.numErrors)
+        Assert.Equal(1, result.fileExceptions("Tmp3D").numentries)
         Assert.Equal({"Curb_dp Curb Curb Design-3d", "Text_Roadway_dp No feature name No feature definition Design-3d", "Foo_pm   Design-3d"},
                      Rows(errors, Function(e) e.invalidlayer & " " & e.featureName & " " & e.featureDefinition & " " & e.model))
     End Sub
@@ -79,6 +81,11 @@ Public Class RuleTests
         Assert.Equal(5, result.numEntities)
         Assert.Equal({"3||", "|2|", "||Dashed"}, Rows(errors, Function(e) e.invalidColor & "|" & e.invalidWeight & "|" & e.invalidLineType))
         Assert.Equal({"1", "2", "3"}, errors.entErrors.Keys.Select(Function(id) id.Low.ToString()))
+
+        ' A critical level known by its standard name under another number.
+        File.WriteAllLines(Path.Combine(root, "roadway/dsgnrd02.dgn"), {"level CL_Const_dp 555", "line level=CL_Const_dp color=3"})
+        result = Scan(Path.Combine(root, "roadway/dsgnrd02.dgn"), errors)
+        Assert.Equal({"3||"}, Rows(errors, Function(e) e.invalidColor & "|" & e.invalidWeight & "|" & e.invalidLineType))
     End Sub
 
     <Fact>
