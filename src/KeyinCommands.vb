@@ -1294,6 +1294,7 @@ Public Class KeyinCommands
             'hash code for an empty file!!
             sHash = "DA39A3EE-5E6B4B0D-3255BFEF-95601890-AFD80709"
         End If
+        oFStream.Close()
 
 
         Return UCase(sHash)
@@ -1406,6 +1407,8 @@ Public Class KeyinCommands
 
             If interactive Or showStatus Then
                 screenWidget.Close()
+                screenWidget.Dispose()
+            Else
                 screenWidget.Dispose()
             End If
 
@@ -2045,7 +2048,7 @@ Public Class KeyinCommands
     ''' <summary>
     ''' Repairs unreadable element properties in place and rewrites the element, so a scan can
     ''' change the file it scans. Cell headers, shared cells and shared cell definitions are left
-    ''' alone. A null level is replaced with the active file's Default level.
+    ''' alone. A null level is replaced with the Default level of the element's own design file.
     ''' </summary>
     Private Shared Sub FixCorruptElements(ByRef ele As MicroStationDGN.Element,
                                           ByRef lvl As MicroStationDGN.Level,
@@ -2064,7 +2067,7 @@ Public Class KeyinCommands
 
                     If lvl Is Nothing Then
 
-                        lvl = DirectCast(m_App.ActiveDesignFile.Levels.Find("Default"), MicroStationDGN.Level)
+                        lvl = DirectCast(modRef.DesignFile.Levels.Find("Default"), MicroStationDGN.Level)
 
                         ele.Level = lvl
 
@@ -2081,7 +2084,7 @@ Public Class KeyinCommands
                     'there really should be a flag/group/mechanism for users to
                     'know an error was detected - the level was corrected, thus hiding the glitch!
 
-                    lvl = DirectCast(m_App.ActiveDesignFile.Levels.Find("Default"), MicroStationDGN.Level)
+                    lvl = DirectCast(modRef.DesignFile.Levels.Find("Default"), MicroStationDGN.Level)
 
                     ele.Level = lvl
 
@@ -3089,6 +3092,7 @@ Public Class KeyinCommands
             Try
                 Dim sr As New IO.StreamReader(prodLocation)
                 version = sr.ReadLine()
+                sr.Close()
             Catch eV8 As System.Exception
 
             End Try

@@ -88,8 +88,8 @@ Public Class uStnQCInspector
             ' True but never back to False.
             If e.WhenCode = Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.After Then
                 Dim Loc As String = Assembly.GetExecutingAssembly().Location   'able to get xml file
-                Dim longFileName = Loc.Replace("apps\ustnQCInspector\CONNECTQCInspector.dll", String.Empty) & "standardsData\CADDStandards.xml"
-                Dim longfileLookupName = Loc.Replace("apps\ustnQCInspector\CONNECTQCInspector.dll", String.Empty) & "standardsData\CADDStandardsLookup.xml"
+                Dim longFileName = Loc.ToLower.Replace("apps\ustnqcinspector\connectqcinspector.dll", String.Empty) & "standardsData\CADDStandards.xml"
+                Dim longfileLookupName = Loc.ToLower.Replace("apps\ustnqcinspector\connectqcinspector.dll", String.Empty) & "standardsData\CADDStandardsLookup.xml"
                 Try
                     Dim dfile As New FileInfo(longFileName)
                     Dim dfileLookup = New FileInfo(longfileLookupName)
@@ -190,9 +190,9 @@ Public Class uStnQCInspector
                     If iniFile.Exists Then
                         Dim iniIO As New IniFile(iniF)
                         EnvironmentVersion = iniIO.GetString("EnvironmentSettings", "EnvironmentVersion", "FDOTORD")
-                        ' CInt throws on a non-numeric value. The outer catch then skips the
-                        ' config override and the zero check below.
-                        CloseDialogTime = CInt(iniIO.GetString("EnvironmentSettings", "CloseDialogTime", "2"))
+                        ' A non-numeric value leaves the default of 2 in place.
+                        Dim iniTime As String = iniIO.GetString("EnvironmentSettings", "CloseDialogTime", "2")
+                        If IsNumeric(iniTime) Then CloseDialogTime = CInt(iniTime)
                     Else
                         EnvironmentVersion = "FDOTORD"
                     End If
