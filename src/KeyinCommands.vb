@@ -1407,10 +1407,8 @@ Public Class KeyinCommands
 
             If interactive Or showStatus Then
                 screenWidget.Close()
-                screenWidget.Dispose()
-            Else
-                screenWidget.Dispose()
             End If
+            screenWidget.Dispose()
 
         Catch e As NullReferenceException
             ' Only a NullReferenceException is absorbed here. Other exceptions reach ScanFile's
