@@ -41,7 +41,7 @@ Public Class KeyinCommands
     ''' <remarks>uStnQCInspector.KeyinCommands.FileVersion</remarks>
     Public Shared Sub FileVersion(ByVal unparsed As String)
         Dim oDgnFile As MicroStationDGN.DesignFile
-        oDgnFile = DirectCast(m_App.ActiveDesignFile, MicroStationDGN.DesignFile)
+        oDgnFile = m_App.ActiveDesignFile
         Dim dgnVersion As String = String.Empty
         ' Only the first character of each version number is tested, so minor 12 counts as
         ' starting with 1. Example: 8:11 is labelled Select Series; any other combination without
@@ -1084,11 +1084,11 @@ Public Class KeyinCommands
                 ' openGraphical False opens the file for program access. True opens it as the
                 ' active design file instead.
                 If openGraphical = False Then
-                    dgnFile = DirectCast(m_App.OpenDesignFileForProgram(filename, True), MicroStationDGN.DesignFile)
+                    dgnFile = m_App.OpenDesignFileForProgram(filename, True)
                     Call m_App.CommandState.UpdateElementDependencyState
                     Threading.Thread.Sleep(1000)
                 Else
-                    dgnFile = DirectCast(m_App.OpenDesignFile(filename, True), MicroStationDGN.DesignFile)
+                    dgnFile = m_App.OpenDesignFile(filename, True)
                 End If
             Catch eV7z As System.Exception
                 ' A file that cannot be opened is reported as corrupt or access denied, and the
@@ -1104,7 +1104,7 @@ Public Class KeyinCommands
                 Return fileerror
             End Try
         Else
-            dgnFile = DirectCast(m_App.ActiveDesignFile, MicroStationDGN.DesignFile)
+            dgnFile = m_App.ActiveDesignFile
         End If
         Dim majorversion As Integer = dgnFile.FormatMajorVersion
         Dim minorversion As Integer = dgnFile.FormatMinorVersion
@@ -1204,7 +1204,7 @@ Public Class KeyinCommands
                 ' then truncated again to a whole percent. Example: 3 errors in 7 entities gives
                 ' 3/7 = 0.428571, truncated to 0.4285, so 1 - 0.4285 = 0.5715, times 100 is 57.15,
                 ' and Int gives 57.
-                Dim cs As Double = (1 - (Int(CType(modelerrors, Double) / CType(modelentities, Double) * 10000) / 10000)) * 100
+                Dim cs As Double = (1 - (Int(modelerrors / modelentities * 10000) / 10000)) * 100
                 Dim percent As Integer = CInt(Int(cs))
                 ' Truncation can turn a very small error rate into 100. For instance, 1 error in
                 ' 200000 entities gives Int(0.05) = 0 and so 100. Such a file is reported as 99,
@@ -1282,7 +1282,7 @@ Public Class KeyinCommands
         Dim SHA1 As New Security.Cryptography.SHA1CryptoServiceProvider
         Dim fi As New FileInfo(sFilePath)
         If Not fi.Exists Then
-            Return CStr(0)
+            Return "0"
 
         End If
         Dim oFStream As IO.Stream = New IO.FileStream(sFilePath, IO.FileMode.Open, IO.FileAccess.Read)
@@ -1379,7 +1379,7 @@ Public Class KeyinCommands
 
             Dim screenWidget As New frmLayerLoading
 
-            elemEnum = DirectCast(BuildElementEnumerator(modref), MicroStationDGN.ElementEnumerator)
+            elemEnum = BuildElementEnumerator(modref)
             screenWidget.Label1.Text = "Scanning Model: " & modref.Name
             screenWidget.Refresh()
             ' Shown for interactive scans or when showStatus is set. Batch scans pass False for
@@ -1393,7 +1393,7 @@ Public Class KeyinCommands
             ' first.
             While elemEnum.MoveNext AndAlso Not screenWidget.mycancel
 
-                CheckElements(DirectCast(elemEnum.Current, MicroStationDGN.Element), modref, index, entitycount, inValidModelLayers, validModelLayers, validLevelNames, validLevelNumbers,
+                CheckElements(elemEnum.Current, modref, index, entitycount, inValidModelLayers, validModelLayers, validLevelNames, validLevelNumbers,
                               criticalLayers, criticalLayerNumbers, levelList, detailReport, exceptionList, entErrorList, errorcount, fileExceptions, False, rule, modref.DesignFile.Name)
 
                 index += 1
@@ -1458,7 +1458,7 @@ Public Class KeyinCommands
                 ' a non-sub-element.
                 isCellSubElement = True
                 While subelems.MoveNext()
-                    Dim subElement As MicroStationDGN.Element = DirectCast(subelems.Current, MicroStationDGN.Element)
+                    Dim subElement As MicroStationDGN.Element = subelems.Current
                     CheckElements(subElement, modRef, curElementIndex, _
                                    entityCount, inValidModelLayers, _
                                    validModelLayers, validLevelNames, _
@@ -1612,7 +1612,7 @@ Public Class KeyinCommands
 
         Dim subelems As MicroStationDGN.ElementEnumerator = cell.GetSubElements
         While subelems.MoveNext()
-            Dim subElement As MicroStationDGN.Element = DirectCast(subelems.Current, MicroStationDGN.Element)
+            Dim subElement As MicroStationDGN.Element = subelems.Current
             If subelems.Current.IsCellElement Then
                 RecurseCellElements(subelems.Current, rule)
             Else
@@ -1826,7 +1826,7 @@ Public Class KeyinCommands
             Dim celemEnum = celem.GetSubElements()
             While (celemEnum.MoveNext())
 
-                Dim oElem As MicroStationDGN.Element = DirectCast(celemEnum.Current, MicroStationDGN.Element)
+                Dim oElem As MicroStationDGN.Element = celemEnum.Current
                 If celemEnum.Current.IsCellElement Then
                     QCElement(celemEnum.Current, byLevelColor, byLevelWeight, byLevelStyle, entityHasError, entError, detailReport, isCellSubElement)
                 End If
@@ -1984,7 +1984,7 @@ Public Class KeyinCommands
 
 
                 Dim pHandler As MicroStationDGN.PropertyHandler
-                pHandler = DirectCast(m_App.CreatePropertyHandler(ele), MicroStationDGN.PropertyHandler)
+                pHandler = m_App.CreatePropertyHandler(ele)
                 ' Feature properties are read through a property handler. A missing property, or
                 ' any failure, gives the placeholder texts.
                 If pHandler.SelectByAccessString("FeatureName") Then
@@ -2065,7 +2065,7 @@ Public Class KeyinCommands
 
                     If lvl Is Nothing Then
 
-                        lvl = DirectCast(modRef.DesignFile.Levels.Find("Default"), MicroStationDGN.Level)
+                        lvl = modRef.DesignFile.Levels.Find("Default")
 
                         ele.Level = lvl
 
@@ -2082,7 +2082,7 @@ Public Class KeyinCommands
                     'there really should be a flag/group/mechanism for users to
                     'know an error was detected - the level was corrected, thus hiding the glitch!
 
-                    lvl = DirectCast(modRef.DesignFile.Levels.Find("Default"), MicroStationDGN.Level)
+                    lvl = modRef.DesignFile.Levels.Find("Default")
 
                     ele.Level = lvl
 
@@ -2123,7 +2123,7 @@ Public Class KeyinCommands
 
                 Catch ex As Exception
 
-                    ele.LineStyle = DirectCast(m_App.ByLevelLineStyle(), MicroStationDGN.LineStyle)
+                    ele.LineStyle = m_App.ByLevelLineStyle()
 
                     ele.Rewrite()
 
@@ -2258,11 +2258,11 @@ Public Class KeyinCommands
         ' As in ScanFile, interactive scans and scans of the active file use the active design
         ' file.
         If Not filename.ToLower() = m_App.ActiveDesignFile.FullName.ToLower() AndAlso Not interactive Then
-            dgnFile = DirectCast(m_App.OpenDesignFileForProgram(filename, True), MicroStationDGN.DesignFile)
+            dgnFile = m_App.OpenDesignFileForProgram(filename, True)
 
         Else
 
-            dgnFile = DirectCast(m_App.ActiveDesignFile, MicroStationDGN.DesignFile)
+            dgnFile = m_App.ActiveDesignFile
 
         End If
 
@@ -2319,7 +2319,7 @@ Public Class KeyinCommands
             If modelerrors > 0 And Not modelerrors = modelentities Then
                 ' Same formula as ScanFile. Example: 1 error in 3 entities gives Int(3333.33) =
                 ' 3333, then 1 - 0.3333 = 0.6667, so 66.
-                Dim cs As Double = (1 - (Int(CType(modelerrors, Double) / CType(modelentities, Double) * 10000) / 10000)) * 100
+                Dim cs As Double = (1 - (Int(modelerrors / modelentities * 10000) / 10000)) * 100
                 Dim percent As Integer = CInt(Int(cs))
 
                 If percent = 100 Then
@@ -2431,7 +2431,7 @@ Public Class KeyinCommands
             elemScancriteria.IncludeType(MicroStationDGN.MsdElementType.msdElementTypeMeshHeader)
 
             Dim index As Integer = 0
-            elemEnum = DirectCast(modref.Scan(elemScancriteria), MicroStationDGN.ElementEnumerator)
+            elemEnum = modref.Scan(elemScancriteria)
             Dim screenWidget As New frmLayerLoading
 
             screenWidget.Label1.Text = "Scanning Model: " & modref.Name
@@ -2462,7 +2462,7 @@ Public Class KeyinCommands
                     ' and the element is rewritten. If that also fails, the element is counted but
                     ' not checked.
                     Try
-                        lvl = DirectCast(m_App.ActiveDesignFile.Levels.Find("Default"), MicroStationDGN.Level)
+                        lvl = m_App.ActiveDesignFile.Levels.Find("Default")
                         elemEnum.Current.Level = lvl
                         elemEnum.Current.Rewrite()
                     Catch exc As Exception
@@ -2473,7 +2473,7 @@ Public Class KeyinCommands
                 levelName = ""
                 index += 1
 
-                ele = DirectCast(elemEnum.Current, MicroStationDGN.Element)
+                ele = elemEnum.Current
                 ' Counted even when lvl is Nothing, so unchecked elements raise the percent.
                 entitycount = entitycount + 1
                 'element level exists, process element
