@@ -109,7 +109,7 @@ Public Class KeyinCommands
             Dim filelist As New List(Of String)
             Dim allFiles As New List(Of String)
             Dim frmProject As New frmSelectProject
-            Dim res As DialogResult = frmProject.ShowDialog()
+            frmProject.ShowDialog()
 
             ' An empty selection, including a cancelled dialog, does nothing.
             If Not String.IsNullOrEmpty(frmProject.selectedFolder) Then
@@ -119,7 +119,6 @@ Public Class KeyinCommands
                     ' Only folders holding a _meta_info subfolder count as projects, and the
                     ' report is written there.
                     If Directory.Exists(proj & "\_meta_info") Then
-                        Dim i As Integer = 1
                         ' Every .dgn under the project, in all subfolders, is scanned.
                         For Each locfile In Directory.GetFiles(proj, "*.dgn", SearchOption.AllDirectories)
 
@@ -184,14 +183,13 @@ Public Class KeyinCommands
             Dim filelist As New List(Of String)
             Dim allFiles As New List(Of String)
             Dim frmProject As New frmSelectProject
-            Dim res As DialogResult = frmProject.ShowDialog()
+            frmProject.ShowDialog()
 
             If Not String.IsNullOrEmpty(frmProject.selectedFolder) Then
                 hasQCProjectRun = True
                 proj = frmProject.selectedFolder
                 If Directory.Exists(proj) Then
                     If Directory.Exists(proj & "\_meta_info") Then
-                        Dim i As Integer = 1
                         For Each locfile In Directory.GetFiles(proj, "*.dgn", SearchOption.AllDirectories)
 
                             allFiles.Add(locfile)
@@ -249,7 +247,6 @@ Public Class KeyinCommands
         If validRuleFile = True Then
 
             Dim frmBatch As New frmFolderPicker
-            Dim haveInfo As Boolean = False
             Dim dialogClosed As Boolean = False
             ' The user's file and model are saved because the scan opens other design files. Both
             ' are restored after a completed run.
@@ -370,15 +367,13 @@ Public Class KeyinCommands
             ' FindWindow with no class name matches a top-level window with exactly this title. If
             ' one is open, the call returns without scanning.
             Dim dbHandle As IntPtr = FindWindow(Nothing, dbName)
-            Dim nullHandle As New IntPtr(0)
-            If dbHandle <> nullHandle Then
+            If dbHandle <> IntPtr.Zero Then
                 Exit Sub
             End If
             ' Reset here so a cancel from an earlier scan does not hide these results.
             scanningCanceled = False
 
             Dim mesg As String = ""
-            Dim justZ As Integer = 2
             Dim filelist As New List(Of String)
             Dim results As New clsFileError
             Dim errors As New Dictionary(Of String, clsEntityErrorList)
@@ -498,13 +493,11 @@ Public Class KeyinCommands
             Dim dbName As String = "QC Legacy (v" + My.Application.Info.Version.ToString() + ")"
             ' Same single-window guard as QCQuick, matched on the legacy title.
             Dim dbHandle As IntPtr = FindWindow(Nothing, dbName)
-            Dim nullHandle As New IntPtr(0)
-            If dbHandle <> nullHandle Then
+            If dbHandle <> IntPtr.Zero Then
                 Exit Sub
             End If
             scanningCanceled = False
             Dim mesg As String = ""
-            Dim justZ As Integer = 2
             Dim filelist As New List(Of String)
             Dim results As clsFileError
             Dim errors As New Dictionary(Of String, clsEntityErrorList)
@@ -756,7 +749,7 @@ Public Class KeyinCommands
                 ' shown.
                 If errorCount > maxErrorToProcess Then
                     If Not GotExceptions Then
-                        Dim answer As DialogResult = MsgBox("Current file contains " & entityErrors.Count & " errors" + vbLf + _
+                        MsgBox("Current file contains " & entityErrors.Count & " errors" + vbLf + _
                                "For performance reasons QCInspector will process errors in batches of " & maxErrorToProcess)
                     End If
                     Exit For
@@ -804,14 +797,11 @@ Public Class KeyinCommands
         Try
             Cursor.Current = Cursors.WaitCursor
             Dim qcDataGridView As New frmTranslationGridView
-            Dim critical As String
             ' Critical status changes only the label text here. The legacy grid shows no pass or
             ' fail mark.
             If isCriticalFile = True Then
-                critical = "Critical File"
                 qcDataGridView.lblCritical.Text = "Critical File Status: Critical"
             Else
-                critical = "Non-Critical File"
                 qcDataGridView.lblCritical.Text = "Critical File Status: Non-Critical"
             End If
 
@@ -838,7 +828,6 @@ Public Class KeyinCommands
 
 
             Dim errorCount As Integer = 0
-            Dim dataGridRow As Integer
 
 
             For Each entityError As KeyValuePair(Of String, clsEntityErrorList) In entityErrors
@@ -860,7 +849,7 @@ Public Class KeyinCommands
                     entityData(4) = entityError.Key.ToString
 
 
-                    dataGridRow = qcDataGridView.DataGridView1.Rows.Add(entityData)
+                    qcDataGridView.DataGridView1.Rows.Add(entityData)
 
                     entityCountMin = entityCountMin + 1
 
@@ -872,7 +861,7 @@ Public Class KeyinCommands
                 Next
                 If errorCount > maxErrorToProcess Then
                     If Not GotExceptions Then
-                        Dim answer As DialogResult = MsgBox("Current file contains " & entityErrors.Count & " errors" + vbLf + _
+                        MsgBox("Current file contains " & entityErrors.Count & " errors" + vbLf + _
                                "For performance reasons QCInspector will process errors in batches of " & maxErrorToProcess)
                     End If
                     Exit For
@@ -957,7 +946,6 @@ Public Class KeyinCommands
                 progress.Refresh()
                 ' DoEvents lets the Cancel button set cancelScan between files.
                 System.Windows.Forms.Application.DoEvents()
-                fileitem = New clsFileError
                 currentfilename = f
 
                 ' interactive and showStatus are False here, so ScanFile opens any file other than
@@ -1024,7 +1012,6 @@ Public Class KeyinCommands
         Dim modelerrors As Integer = 0
         Dim modelentities As Integer = 0
         Dim inValidModelLayers As Boolean = False
-        Dim suppressValidLayerCheck As Boolean = False
 
         Dim lastmodified As String = ""
         Dim lastSavedBy As String = ""
@@ -1049,8 +1036,7 @@ Public Class KeyinCommands
         modelerrors = 0
         modelentities = 0
 
-        Dim fixfinfo As New FileInfo(filename)
-        Dim mask As String = fixfinfo.Name
+        Dim mask As String = fi.Name
         Dim maskName As String = Files.GetFileMask(mask)
         Dim rule As String = Files.GetRuleName(mask)
         Dim fileInCorrectFolder As Boolean = False
@@ -1475,7 +1461,6 @@ Public Class KeyinCommands
                 ' Runs before the level name is read, so an element moved to the Default level is
                 ' checked against that level. This can rewrite the element in its design file.
                 FixCorruptElements(element, lvl, modRef)
-                Dim levelName As String = ""
                 curElementIndex += 1
                 Try
                     'element level exists, process element
@@ -1552,7 +1537,6 @@ Public Class KeyinCommands
                                                 err.objType = element.Type.ToString() + " [Cell sub-element]  (" + element.Level.Name + ")"
                                             End If
                                         Catch ex As Exception
-                                            Dim cat As Integer = 0
                                         End Try
 
                                     Else
@@ -1579,7 +1563,6 @@ Public Class KeyinCommands
                                 End If
                             End If
                         Catch ex As Exception
-                            Dim cat As Integer = 0
                         End Try
                     End If
                     Try
@@ -1590,7 +1573,6 @@ Public Class KeyinCommands
                             recordException(fileExceptions, exceptionEntry)
                         End If
                     Catch ex As Exception
-                        Dim cat As Integer = 0
                     End Try
 
                 Catch ex As Exception
@@ -1612,7 +1594,6 @@ Public Class KeyinCommands
 
         Dim subelems As MicroStationDGN.ElementEnumerator = cell.GetSubElements
         While subelems.MoveNext()
-            Dim subElement As MicroStationDGN.Element = subelems.Current
             If subelems.Current.IsCellElement Then
                 RecurseCellElements(subelems.Current, rule)
             Else
@@ -1826,7 +1807,6 @@ Public Class KeyinCommands
             Dim celemEnum = celem.GetSubElements()
             While (celemEnum.MoveNext())
 
-                Dim oElem As MicroStationDGN.Element = celemEnum.Current
                 If celemEnum.Current.IsCellElement Then
                     QCElement(celemEnum.Current, byLevelColor, byLevelWeight, byLevelStyle, entityHasError, entError, detailReport, isCellSubElement)
                 End If
@@ -2188,7 +2168,6 @@ Public Class KeyinCommands
     ''' <remarks>Levels are found by either level name or level number</remarks>
     Private Shared Function isLayerCritical(ByVal levelName As String, ByVal levelNumber As Integer,
                                             ByRef levelList As List(Of Domain.ConnectLevelData)) As Boolean
-        Dim isValid2DLayer As Boolean = False
         Dim isCritical As Boolean = False
         ' The first entry matching by number, or by case-insensitive name, decides. The level is
         ' critical when any of color, line style or weight must be ByLevel.
@@ -2277,7 +2256,6 @@ Public Class KeyinCommands
         ' rule takes the invalid-filename branch.
         If Not rule = String.Empty Then
 
-            Dim elementExceptions As New List(Of ruleExceptions)
             Dim namedExceptions As New Dictionary(Of String, exceptionEntry)
             Try
 
@@ -2387,8 +2365,6 @@ Public Class KeyinCommands
         ' The criteria below list the same element types as BuildElementEnumerator. Unlike
         ' CheckElements, cell contents are not descended into.
         Dim elemEnum As Bentley.Interop.MicroStationDGN.ElementEnumerator
-        Dim lastmodels As New List(Of String)
-        Dim currentmodels As New List(Of String)
         Dim elemScancriteria As MicroStationDGN.ElementScanCriteria = New MicroStationDGN.ElementScanCriteria()
         Try
 
@@ -2443,7 +2419,6 @@ Public Class KeyinCommands
 
             While elemEnum.MoveNext AndAlso Not screenWidget.mycancel
                 Dim lvl As MicroStationDGN.Level
-                Dim levelName As String
                 Dim ele As MicroStationDGN.Element
                 Try
                     ' Cell headers, shared cells and shared cell definitions get no level, so they
@@ -2470,7 +2445,6 @@ Public Class KeyinCommands
                         MsgBox("Corrupt element level definition found")
                     End Try
                 End Try
-                levelName = ""
                 index += 1
 
                 ele = elemEnum.Current
@@ -2607,7 +2581,6 @@ Public Class KeyinCommands
                 Next
             End If
         Catch eV7 As Exception
-            Dim jff As Integer = 0
         End Try
         Return False
 
@@ -3035,7 +3008,6 @@ Public Class KeyinCommands
                         qcExcpeption.description = xentry.Value.description
                         qcExcpeption.numEntries = xentry.Value.numentries
                         qcExcpeption.numEntriesString = qcExcpeption.numEntries
-                        Dim kvp As KeyValuePair(Of String, QCReport._ExceptionEntry) = Nothing
                         qcReportItem._ExceptionList.Add(xentry.Key, qcExcpeption)
                     Next
 
@@ -3049,7 +3021,7 @@ Public Class KeyinCommands
 
             Next
             newreport.WriteQCReportFile(filename)
-            Dim xml As String = newreport.GenerateReportHashcode()
+            newreport.GenerateReportHashcode()
 
             Try
                 Dim outInfo As New System.IO.FileInfo(filename)
@@ -3085,7 +3057,6 @@ Public Class KeyinCommands
         Dim devLocation As String = System.Reflection.Assembly.GetExecutingAssembly().Location.ToLower()
         Dim prodLocation As String = devLocation.ToLower().Replace("organization-civil\peltelin\apps\ustnqcinspector\connectqcinspector.dll", "version.txt")
 
-        Dim vznum As Integer = 0
         If IO.File.Exists(prodLocation) Then
             Try
                 Dim sr As New IO.StreamReader(prodLocation)

@@ -125,8 +125,6 @@ Public Class uStnQCInspector
 
         m_App = Utilities.ComApp
         fileCloseFlag = True
-        Dim tempfolder As String = System.IO.Path.GetTempPath()
-        Dim di As DirectoryInfo = New DirectoryInfo(tempfolder)
         Dim fldrLoc As String = Assembly.GetExecutingAssembly().Location   'able to get xml file
         ' This leaves the install folder with its trailing separator, with each "%" replaced by a
         ' space.
