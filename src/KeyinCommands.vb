@@ -162,8 +162,8 @@ Public Class KeyinCommands
             If res = DialogResult.Yes Then
                 Try
                     m_App.Quit()
-                Catch eV7 As System.Exception
-                    MessageBox.Show("Exception trying to close application" + vbCrLf + eV7.Message)
+                Catch ex As System.Exception
+                    MessageBox.Show("Exception trying to close application" + vbCrLf + ex.Message)
                 End Try
             End If
         End If
@@ -230,8 +230,8 @@ Public Class KeyinCommands
             If res = DialogResult.Yes Then
                 Try
                     m_App.Quit()
-                Catch eV7 As System.Exception
-                    MessageBox.Show("Exception trying to close application" + vbCrLf + eV7.Message)
+                Catch ex As System.Exception
+                    MessageBox.Show("Exception trying to close application" + vbCrLf + ex.Message)
                 End Try
             End If
         End If
@@ -996,8 +996,8 @@ Public Class KeyinCommands
             ' empty, so in 2D models every level fails the name and number checks unless the rule
             ' is open.
             levelList = PELTELIN.CADD.Standards.Levels.GetConnectLevelsByFileName(fi.Name, True)
-        Catch eV7 As System.Exception
-            MessageBox.Show(eV7.Message)
+        Catch ex As System.Exception
+            MessageBox.Show(ex.Message)
         End Try
 
 
@@ -1076,7 +1076,7 @@ Public Class KeyinCommands
                 Else
                     dgnFile = m_App.OpenDesignFile(filename, True)
                 End If
-            Catch eV7z As System.Exception
+            Catch ex As System.Exception
                 ' A file that cannot be opened is reported as corrupt or access denied, and the
                 ' batch goes on with the next file.
                 Dim fileerror As New clsFileError
@@ -1140,8 +1140,8 @@ Public Class KeyinCommands
                     End If
                 Next
 
-            Catch eV7z As System.Exception
-                MessageBox.Show(eV7z.Message)
+            Catch ex As System.Exception
+                MessageBox.Show(ex.Message)
                 Debug.Print("Error in uStnQCInspector.ScanFile routine")
             End Try
             ' A file opened for program access is closed once its models are scanned.
@@ -1500,7 +1500,7 @@ Public Class KeyinCommands
                                          validLevelNames, validLevelNumbers, criticalLayers, criticalLayerNumbers,
                                          levelList, detailReport, exceptionList, exceptionEntry, openfilehasexceptions,
                                          isCellSubElement, rule)
-                            Catch eV7 As System.Exception
+                            Catch ex As System.Exception
 
                             End Try
                         Else
@@ -1510,7 +1510,7 @@ Public Class KeyinCommands
                                              validLevelNames, validLevelNumbers,
                                              criticalLayers, criticalLayerNumbers,
                                              levelList, detailReport, exceptionList, exceptionEntry, openfilehasexceptions, isCellSubElement, rule)
-                            Catch eV7 As System.Exception
+                            Catch ex As System.Exception
 
                             End Try
 
@@ -1980,7 +1980,7 @@ Public Class KeyinCommands
                     entError.featureDefinition = "No feature definition"
                 End If
 
-            Catch EV7 As Exception
+            Catch ex As Exception
                 entError.featureName = "No feature name"
                 entError.featureDefinition = "No feature definition"
 
@@ -2075,7 +2075,7 @@ Public Class KeyinCommands
                     ' Reading each property is the test. A read that throws resets that property
                     ' to ByLevel and rewrites the element: -1 for color and weight, and the
                     ' ByLevel style for line style.
-                    Dim slvl As Integer = ele.Color
+                    Dim color As Integer = ele.Color
 
                 Catch ex As Exception
 
@@ -2277,7 +2277,7 @@ Public Class KeyinCommands
                 Next
 
 
-            Catch eV7z As System.Exception
+            Catch ex As System.Exception
                 Debug.Print("Error in uStnQCInspector.ScanFile routine")
             End Try
             Dim fileerror As New clsFileError
@@ -2580,7 +2580,7 @@ Public Class KeyinCommands
                     End If
                 Next
             End If
-        Catch eV7 As Exception
+        Catch ex As Exception
         End Try
         Return False
 
@@ -3062,7 +3062,7 @@ Public Class KeyinCommands
                 Dim sr As New IO.StreamReader(prodLocation)
                 version = sr.ReadLine()
                 sr.Close()
-            Catch eV8 As System.Exception
+            Catch ex As System.Exception
 
             End Try
         End If
