@@ -2073,8 +2073,8 @@ Public Class KeyinCommands
                 Try
 
                     ' Reading each property is the test. A read that throws resets that property
-                    ' to ByLevel and rewrites the element: -1 for color and weight, and the
-                    ' ByLevel style for line style.
+                    ' to ByLevel and rewrites the element: -1 for color, Weight.ByLevel for weight
+                    ' and the ByLevel style for line style.
                     Dim color As Integer = ele.Color
 
                 Catch ex As Exception
@@ -2091,7 +2091,7 @@ Public Class KeyinCommands
 
                 Catch ex As Exception
 
-                    ele.LineWeight = -1
+                    ele.LineWeight = Bentley.DgnPlatformNET.Weight.ByLevel
 
                     ele.Rewrite()
 
